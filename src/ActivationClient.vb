@@ -50,7 +50,9 @@ Public NotInheritable Class ActivationClient
         End Property
 
         Public Overloads Function Equals(ByVal OtherItem As ActivatableItem) As Boolean
-
+            Return OtherItem IsNot Nothing AndAlso String.Equals(_Name, OtherItem.Name) AndAlso _
+                   String.Equals(_Description, OtherItem.Description) AndAlso _
+                   _IsSite = OtherItem.IsSite AndAlso _PrimaryKey = OtherItem.PrimaryKey
         End Function
 
         Public Overrides Function Equals(ByVal OtherItem As Object) As Boolean
