@@ -280,6 +280,7 @@ Public NotInheritable Class ActivationClient
 
             TotalRead += BytesRead
         Loop
+        Response.Close()
 
         DataIn.Seek(0, SeekOrigin.Begin)
 
@@ -355,6 +356,7 @@ Public NotInheritable Class ActivationClient
 
             TotalRead += BytesRead
         Loop
+        Response.Close()
 
         DataIn.Seek(0, SeekOrigin.Begin)
 
@@ -438,6 +440,7 @@ Public NotInheritable Class ActivationClient
 
             TotalRead += BytesRead
         Loop
+        Response.Close()
 
         DataIn.Seek(0, SeekOrigin.Begin)
 
@@ -542,6 +545,7 @@ Public NotInheritable Class ActivationClient
 
             TotalRead += BytesRead
         Loop
+        Response.Close()
 
         DataIn.Seek(0, SeekOrigin.Begin)
 
