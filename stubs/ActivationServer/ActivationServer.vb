@@ -55,13 +55,16 @@ Module ActivationServer
                 Return String.Format("Contact from {0} {1} (serial {2}, MAC {3}, computer {4}, site {5}, {6}): shut down", _
                                      AssemblyName, Version, Serial, MacAddress, ComputerName, SitePK, Location)
 
-            Case ActivatableItemsRequest, ActivationRequest
-                Dim Email As String = Reader.ReadString
-                Dim Password As String = Reader.ReadString
-                Dim Serial As String = Reader.ReadString
-                Dim MacAddress As String = Reader.ReadString
-                Dim ComputerName As String = Reader.ReadString
-                Dim Message As String = "The serial number " & Serial & " is not activated by this server"
+            Case ActivatableItemsRequest, ActivationRequest, DeactivationRequest, DeactivationRequestExpired
+                ' E-mail and password (empty for a deactivation), serial, MAC address, computer name
+                Dim Fields As String() = Enumerable.Range(0, 5).Select(Function(i) Reader.ReadString).ToArray
+                If Request = DeactivationRequest OrElse Request = DeactivationRequestExpired Then
+                    Writer.Write(DeactivationResponse)
+                    Writer.Write(False)
+                    Return String.Format("Deactivation of serial {2} (MAC {3}, computer {4}): refused", Fields)
+                End If
+
+                Dim Message As String = "The serial number " & Fields(2) & " is not activated by this server"
                 If Request = ActivationRequest Then
                     Dim Count As Integer = Reader.ReadInt32
                     For i As Integer = 1 To Count
@@ -75,18 +78,7 @@ Module ActivationServer
                 Writer.Write(ErrorResponse)
                 Writer.Write(Message & ".")
                 Return String.Format("Request {0} from {1} (MAC {2}, computer {3}): {4}.", _
-                                     Request, Email, MacAddress, ComputerName, Message)
-
-            Case DeactivationRequest, DeactivationRequestExpired
-                Reader.ReadString()
-                Reader.ReadString()
-                Dim Serial As String = Reader.ReadString
-                Dim MacAddress As String = Reader.ReadString
-                Dim ComputerName As String = Reader.ReadString
-                Writer.Write(DeactivationResponse)
-                Writer.Write(False)
-                Return String.Format("Deactivation of serial {0} (MAC {1}, computer {2}): refused", _
-                                     Serial, MacAddress, ComputerName)
+                                     Request, Fields(0), Fields(3), Fields(4), Message)
 
             Case Else
                 Writer.Write(ErrorResponse)
