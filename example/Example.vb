@@ -13,14 +13,15 @@ Module Example
         Console.WriteLine("Licence path: " & LicenseInfo.GetStrataFrameLicensePath)
         If Args.Length = 0 Then Return
 
-        Select Case Args(0).ToLowerInvariant
+        Dim Choice As String = Args(0).ToLowerInvariant
+        Select Case Choice
             Case "application"
                 LicenseInfo.ShowNotActivatedWindow(LicenseInfo.WindowStyle.Application, Nothing)
             Case "resultonly"
                 LicenseInfo.ShowNotActivatedWindow(LicenseInfo.WindowStyle.ResultOnly, Nothing)
             Case "dropdown", "modal"
                 ' As in a designer: the property grid hands its editor service to the property's editor.
-                Style = If(Args(0).ToLowerInvariant = "dropdown", LicenseInfo.WindowStyle.DropDown, LicenseInfo.WindowStyle.ModalWindow)
+                Style = If(Choice = "dropdown", LicenseInfo.WindowStyle.DropDown, LicenseInfo.WindowStyle.ModalWindow)
                 Dim Window As New Form With {.Text = "Licensed component", .Size = New Size(400, 300)}
                 Window.Controls.Add(New PropertyGrid With {.Dock = DockStyle.Fill, .SelectedObject = New LicensedComponent})
                 Application.Run(Window)

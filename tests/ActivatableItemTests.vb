@@ -2,9 +2,7 @@ Public Class ActivatableItemTests
 
     <Fact>
     Public Sub ListSurvivesWriteAndRead()
-        Dim Items As New List(Of ActivationClient.ActivatableItem) From {
-            New ActivationClient.ActivatableItem("Framework", "Application framework", False, 1),
-            New ActivationClient.ActivatableItem("Site", "Site licence", True, 42)}
+        Dim Items As List(Of ActivationClient.ActivatableItem) = ActivationClientTests.Items
         Dim Buffer As New MemoryStream
         ActivationClient.ActivatableItem.WriteList(Items, New BinaryWriter(Buffer))
         Buffer.Position = 0

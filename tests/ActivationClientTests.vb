@@ -39,7 +39,7 @@ End Class
 Public Class ActivationClientTests
     Implements IClassFixture(Of ActivationServerFixture)
 
-    Private Shared ReadOnly Items As New List(Of ActivationClient.ActivatableItem) From {
+    Friend Shared ReadOnly Items As New List(Of ActivationClient.ActivatableItem) From {
         New ActivationClient.ActivatableItem("Framework", "Application framework", False, 1),
         New ActivationClient.ActivatableItem("Site", "Site licence", True, 42)}
 
