@@ -110,16 +110,16 @@ Public NotInheritable Class ActivationClient
                                    ByVal Output As MemoryStream) As HttpWebRequest
 
         ' Create the web request
-        Dim WebRequest As HttpWebRequest = CType(HttpWebRequest.Create(Url), HttpWebRequest)
-        WebRequest.ContentLength = Output.Length
-        WebRequest.Method = "POST"
-        WebRequest.ContentType = "application/octet-stream"
-        WebRequest.Proxy = Proxy
+        Dim Request As HttpWebRequest = CType(HttpWebRequest.Create(Url), HttpWebRequest)
+        Request.ContentLength = Output.Length
+        Request.Method = "POST"
+        Request.ContentType = "application/octet-stream"
+        Request.Proxy = Proxy
 
         ' Write to the request stream
-        WebRequest.GetRequestStream.Write(Output.ToArray, 0, CType(Output.Length, Int32))
+        Request.GetRequestStream.Write(Output.ToArray, 0, CType(Output.Length, Int32))
 
-        Return WebRequest
+        Return Request
     End Function
 
     Private Shared Sub InstallLicenseFile(ByVal fileData As Byte())
@@ -234,31 +234,31 @@ Public NotInheritable Class ActivationClient
         OutWriter.Write(Reflection.Assembly.GetCallingAssembly.Location)
 
         ' Create the web request
-        Dim WebRequest As HttpWebRequest = ActivationClient.CreateRequest(SERVER1, WebRequest.GetSystemWebProxy, Output)
+        Dim Request As HttpWebRequest = ActivationClient.CreateRequest(SERVER1, WebRequest.GetSystemWebProxy, Output)
 
         Dim Response As HttpWebResponse = Nothing
         Try
-            Response = CType(WebRequest.GetResponse, HttpWebResponse)
+            Response = CType(Request.GetResponse, HttpWebResponse)
         Catch ex As Exception
             Try
-                WebRequest = ActivationClient.CreateRequest(SERVER2, WebRequest.GetSystemWebProxy, Output)
-                Response = CType(WebRequest.GetResponse, HttpWebResponse)
+                Request = ActivationClient.CreateRequest(SERVER2, WebRequest.GetSystemWebProxy, Output)
+                Response = CType(Request.GetResponse, HttpWebResponse)
             Catch ex2 As Exception
                 Try
-                    WebRequest = ActivationClient.CreateRequest(SERVER3, WebRequest.GetSystemWebProxy, Output)
-                    Response = CType(WebRequest.GetResponse, HttpWebResponse)
+                    Request = ActivationClient.CreateRequest(SERVER3, WebRequest.GetSystemWebProxy, Output)
+                    Response = CType(Request.GetResponse, HttpWebResponse)
                 Catch
                     Try
-                        WebRequest = ActivationClient.CreateRequest(SERVER1, Nothing, Output)
-                        Response = CType(WebRequest.GetResponse, HttpWebResponse)
+                        Request = ActivationClient.CreateRequest(SERVER1, Nothing, Output)
+                        Response = CType(Request.GetResponse, HttpWebResponse)
                     Catch
                         Try
-                            WebRequest = ActivationClient.CreateRequest(SERVER2, Nothing, Output)
-                            Response = CType(WebRequest.GetResponse, HttpWebResponse)
+                            Request = ActivationClient.CreateRequest(SERVER2, Nothing, Output)
+                            Response = CType(Request.GetResponse, HttpWebResponse)
                         Catch
                             Try
-                                WebRequest = ActivationClient.CreateRequest(SERVER3, Nothing, Output)
-                                Response = CType(WebRequest.GetResponse, HttpWebResponse)
+                                Request = ActivationClient.CreateRequest(SERVER3, Nothing, Output)
+                                Response = CType(Request.GetResponse, HttpWebResponse)
                             Catch
                                 Throw ex
                             End Try
@@ -310,31 +310,31 @@ Public NotInheritable Class ActivationClient
         OutWriter.Write(ComputerName)
 
         ' Create the web request
-        Dim WebRequest As HttpWebRequest = ActivationClient.CreateRequest(SERVER1, WebRequest.GetSystemWebProxy, Output)
+        Dim Request As HttpWebRequest = ActivationClient.CreateRequest(SERVER1, WebRequest.GetSystemWebProxy, Output)
 
         Dim Response As HttpWebResponse = Nothing
         Try
-            Response = CType(WebRequest.GetResponse, HttpWebResponse)
+            Response = CType(Request.GetResponse, HttpWebResponse)
         Catch ex As Exception
             Try
-                WebRequest = ActivationClient.CreateRequest(SERVER2, WebRequest.GetSystemWebProxy, Output)
-                Response = CType(WebRequest.GetResponse, HttpWebResponse)
+                Request = ActivationClient.CreateRequest(SERVER2, WebRequest.GetSystemWebProxy, Output)
+                Response = CType(Request.GetResponse, HttpWebResponse)
             Catch ex2 As Exception
                 Try
-                    WebRequest = ActivationClient.CreateRequest(SERVER3, WebRequest.GetSystemWebProxy, Output)
-                    Response = CType(WebRequest.GetResponse, HttpWebResponse)
+                    Request = ActivationClient.CreateRequest(SERVER3, WebRequest.GetSystemWebProxy, Output)
+                    Response = CType(Request.GetResponse, HttpWebResponse)
                 Catch
                     Try
-                        WebRequest = ActivationClient.CreateRequest(SERVER1, Nothing, Output)
-                        Response = CType(WebRequest.GetResponse, HttpWebResponse)
+                        Request = ActivationClient.CreateRequest(SERVER1, Nothing, Output)
+                        Response = CType(Request.GetResponse, HttpWebResponse)
                     Catch
                         Try
-                            WebRequest = ActivationClient.CreateRequest(SERVER2, Nothing, Output)
-                            Response = CType(WebRequest.GetResponse, HttpWebResponse)
+                            Request = ActivationClient.CreateRequest(SERVER2, Nothing, Output)
+                            Response = CType(Request.GetResponse, HttpWebResponse)
                         Catch
                             Try
-                                WebRequest = ActivationClient.CreateRequest(SERVER3, Nothing, Output)
-                                Response = CType(WebRequest.GetResponse, HttpWebResponse)
+                                Request = ActivationClient.CreateRequest(SERVER3, Nothing, Output)
+                                Response = CType(Request.GetResponse, HttpWebResponse)
                             Catch
                                 Throw ex
                             End Try
@@ -394,31 +394,31 @@ Public NotInheritable Class ActivationClient
         ActivatableItem.WriteList(SelectedItems, OutWriter)
 
         ' Create the web request
-        Dim WebRequest As HttpWebRequest = ActivationClient.CreateRequest(SERVER1, WebRequest.GetSystemWebProxy, Output)
+        Dim Request As HttpWebRequest = ActivationClient.CreateRequest(SERVER1, WebRequest.GetSystemWebProxy, Output)
 
         Dim Response As HttpWebResponse = Nothing
         Try
-            Response = CType(WebRequest.GetResponse, HttpWebResponse)
+            Response = CType(Request.GetResponse, HttpWebResponse)
         Catch ex As Exception
             Try
-                WebRequest = ActivationClient.CreateRequest(SERVER2, WebRequest.GetSystemWebProxy, Output)
-                Response = CType(WebRequest.GetResponse, HttpWebResponse)
+                Request = ActivationClient.CreateRequest(SERVER2, WebRequest.GetSystemWebProxy, Output)
+                Response = CType(Request.GetResponse, HttpWebResponse)
             Catch ex2 As Exception
                 Try
-                    WebRequest = ActivationClient.CreateRequest(SERVER3, WebRequest.GetSystemWebProxy, Output)
-                    Response = CType(WebRequest.GetResponse, HttpWebResponse)
+                    Request = ActivationClient.CreateRequest(SERVER3, WebRequest.GetSystemWebProxy, Output)
+                    Response = CType(Request.GetResponse, HttpWebResponse)
                 Catch
                     Try
-                        WebRequest = ActivationClient.CreateRequest(SERVER1, Nothing, Output)
-                        Response = CType(WebRequest.GetResponse, HttpWebResponse)
+                        Request = ActivationClient.CreateRequest(SERVER1, Nothing, Output)
+                        Response = CType(Request.GetResponse, HttpWebResponse)
                     Catch
                         Try
-                            WebRequest = ActivationClient.CreateRequest(SERVER2, Nothing, Output)
-                            Response = CType(WebRequest.GetResponse, HttpWebResponse)
+                            Request = ActivationClient.CreateRequest(SERVER2, Nothing, Output)
+                            Response = CType(Request.GetResponse, HttpWebResponse)
                         Catch
                             Try
-                                WebRequest = ActivationClient.CreateRequest(SERVER3, Nothing, Output)
-                                Response = CType(WebRequest.GetResponse, HttpWebResponse)
+                                Request = ActivationClient.CreateRequest(SERVER3, Nothing, Output)
+                                Response = CType(Request.GetResponse, HttpWebResponse)
                             Catch
                                 Throw ex
                             End Try
@@ -498,32 +498,32 @@ Public NotInheritable Class ActivationClient
         OutWriter.Write(My.Computer.Name)
 
         ' Create the web request
-        Dim WebRequest As HttpWebRequest = ActivationClient.CreateRequest(SERVER1, WebRequest.GetSystemWebProxy, Output)
-        If isExpired Then WebRequest.Timeout = 7000
+        Dim Request As HttpWebRequest = ActivationClient.CreateRequest(SERVER1, WebRequest.GetSystemWebProxy, Output)
+        If isExpired Then Request.Timeout = 7000
 
         Dim Response As HttpWebResponse = Nothing
         Try
-            Response = CType(WebRequest.GetResponse, HttpWebResponse)
+            Response = CType(Request.GetResponse, HttpWebResponse)
         Catch ex As Exception
             Try
-                WebRequest = ActivationClient.CreateRequest(SERVER2, WebRequest.GetSystemWebProxy, Output)
-                Response = CType(WebRequest.GetResponse, HttpWebResponse)
+                Request = ActivationClient.CreateRequest(SERVER2, WebRequest.GetSystemWebProxy, Output)
+                Response = CType(Request.GetResponse, HttpWebResponse)
             Catch ex2 As Exception
                 Try
-                    WebRequest = ActivationClient.CreateRequest(SERVER3, WebRequest.GetSystemWebProxy, Output)
-                    Response = CType(WebRequest.GetResponse, HttpWebResponse)
+                    Request = ActivationClient.CreateRequest(SERVER3, WebRequest.GetSystemWebProxy, Output)
+                    Response = CType(Request.GetResponse, HttpWebResponse)
                 Catch
                     Try
-                        WebRequest = ActivationClient.CreateRequest(SERVER1, Nothing, Output)
-                        Response = CType(WebRequest.GetResponse, HttpWebResponse)
+                        Request = ActivationClient.CreateRequest(SERVER1, Nothing, Output)
+                        Response = CType(Request.GetResponse, HttpWebResponse)
                     Catch
                         Try
-                            WebRequest = ActivationClient.CreateRequest(SERVER2, Nothing, Output)
-                            Response = CType(WebRequest.GetResponse, HttpWebResponse)
+                            Request = ActivationClient.CreateRequest(SERVER2, Nothing, Output)
+                            Response = CType(Request.GetResponse, HttpWebResponse)
                         Catch
                             Try
-                                WebRequest = ActivationClient.CreateRequest(SERVER3, Nothing, Output)
-                                Response = CType(WebRequest.GetResponse, HttpWebResponse)
+                                Request = ActivationClient.CreateRequest(SERVER3, Nothing, Output)
+                                Response = CType(Request.GetResponse, HttpWebResponse)
                             Catch
                                 Throw ex
                             End Try
