@@ -162,43 +162,37 @@ Public NotInheritable Class ActivationClient
         Else
             Dim InstallPath As String = GacMsilFolder + "\VelmeNex License"
             Try
-                AssemblyCache.UninstallAssembly("VelmeNex License, Version=1.0.0.0, Culture=neutral, " + _
-                    "PublicKeyToken=4a99020e74365197, processorArchitecture=MSIL", _
+                AssemblyCache.UninstallAssembly(LicenseInfo.LicenseFileName, _
                     New InstallReference(InstallReferenceGuid.FilePathGuid, "VelmeNex License", "VelmeNex License"), UninstallDisposition)
             Catch
 
             End Try
             Try
-                AssemblyCache.UninstallAssembly("VelmeNex License, Version=1.0.0.0, Culture=neutral, " + _
-                    "PublicKeyToken=4a99020e74365197, processorArchitecture=MSIL", _
+                AssemblyCache.UninstallAssembly(LicenseInfo.LicenseFileName, _
                     New InstallReference(InstallReferenceGuid.MsiGuid, "VelmeNex License", "VelmeNex License"), UninstallDisposition)
             Catch
 
             End Try
             Try
-                AssemblyCache.UninstallAssembly("VelmeNex License, Version=1.0.0.0, Culture=neutral, " + _
-                    "PublicKeyToken=4a99020e74365197, processorArchitecture=MSIL", _
+                AssemblyCache.UninstallAssembly(LicenseInfo.LicenseFileName, _
                     New InstallReference(InstallReferenceGuid.OpaqueGuid, "VelmeNex License", "VelmeNex License"), UninstallDisposition)
             Catch
 
             End Try
             Try
-                AssemblyCache.UninstallAssembly("VelmeNex License, Version=1.0.0.0, Culture=neutral, " + _
-                    "PublicKeyToken=4a99020e74365197, processorArchitecture=MSIL", _
+                AssemblyCache.UninstallAssembly(LicenseInfo.LicenseFileName, _
                     New InstallReference(InstallReferenceGuid.OsInstallGuid, "VelmeNex License", "VelmeNex License"), UninstallDisposition)
             Catch
 
             End Try
             Try
-                AssemblyCache.UninstallAssembly("VelmeNex License, Version=1.0.0.0, Culture=neutral, " + _
-                    "PublicKeyToken=4a99020e74365197, processorArchitecture=MSIL", _
+                AssemblyCache.UninstallAssembly(LicenseInfo.LicenseFileName, _
                     New InstallReference(InstallReferenceGuid.UninstallSubkeyGuid, "VelmeNex License", "VelmeNex License"), UninstallDisposition)
             Catch
 
             End Try
             Try
-                AssemblyCache.UninstallAssembly("VelmeNex License, Version=1.0.0.0, Culture=neutral, " + _
-                    "PublicKeyToken=4a99020e74365197, processorArchitecture=MSIL", Nothing, UninstallDisposition)
+                AssemblyCache.UninstallAssembly(LicenseInfo.LicenseFileName, Nothing, UninstallDisposition)
             Catch
 
             End Try
@@ -483,10 +477,10 @@ Public NotInheritable Class ActivationClient
 
         OutWriter.Write(String.Empty)
         OutWriter.Write(String.Empty)
-        OutWriter.Write(LicenseInfo.GetString("Common_SerialNumber", String.Empty))
+        OutWriter.Write(LicenseInfo.GetString(LicenseInfo.SerialNumberKey, String.Empty))
 
         For Each nic As NetworkInterface In System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces
-            If Common.IsValidInterfaceType(nic) AndAlso MD5Methods.CreateMD5HashHex(nic.GetPhysicalAddress.ToString).Equals(LicenseInfo.GetString("Common_RegistrationKey", String.Empty)) Then
+            If Common.IsValidInterfaceType(nic) AndAlso MD5Methods.CreateMD5HashHex(nic.GetPhysicalAddress.ToString).Equals(LicenseInfo.GetString(LicenseInfo.RegistrationKeyKey, String.Empty)) Then
                 OutWriter.Write(nic.GetPhysicalAddress.ToString)
                 addedPhysical = True
                 Exit For
