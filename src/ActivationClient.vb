@@ -282,8 +282,7 @@ Public NotInheritable Class ActivationClient
         Dim ResponseType As ResponseType = CType(Reader.ReadByte, ResponseType)
 
         If (ResponseType = ResponseType.ContactServerResponse) Then
-            Dim Result As ContactServerResult = CType(Reader.ReadByte, ContactServerResult)
-            Return Result
+            Return CType(Reader.ReadByte, ContactServerResult)
         Else
             Throw New Exception(Reader.ReadString)
         End If
