@@ -95,7 +95,7 @@ Public NotInheritable Class ActivationClient
     End Enum
 
     Private Enum ResponseType As Byte
-        ActivatableItemsResonse = 0
+        ActivatableItemsResponse = 0
         ActivationResponse = 1
         DeactivationResponse = 2
         ContactServerResponse = 3
@@ -356,7 +356,7 @@ Public NotInheritable Class ActivationClient
         Dim Reader As New BinaryReader(DataIn)
         Dim ResponseType As ResponseType = CType(Reader.ReadByte, ResponseType)
 
-        If (ResponseType = ResponseType.ActivatableItemsResonse) Then
+        If (ResponseType = ResponseType.ActivatableItemsResponse) Then
             Return ActivatableItem.ReadList(Reader)
         Else
             Throw New Exception(Reader.ReadString)
